@@ -83,6 +83,17 @@ Public Class MainForm
 
     End Sub
 
+    Private Sub MainForm_MdiChildActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MdiChildActivate
+
+        ' Save works on the active game window's environment, and on none when no window is active.
+        If ActiveMdiChild Is Nothing Then
+            ActiveEnvironment = Nothing
+        Else
+            ActiveEnvironment = DirectCast(ActiveMdiChild, GameForm).Environment
+        End If
+
+    End Sub
+
     Private Sub mnuFileSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileSave.Click
 
         FileSave(_ActiveEnvironment)
@@ -313,6 +324,9 @@ Public Class MainForm
         'load this character set
         Dim GF As Form = New GameForm(Env, GetFont(FileName))
         GF.MdiParent = Me
+        ' Mono raises no MdiChildActivate when the last window closes, so closing one sets the
+        ' active environment too.
+        AddHandler GF.FormClosed, AddressOf MainForm_MdiChildActivate
         GF.Show()
 
         'if first game, make maximized
@@ -355,7 +369,7 @@ Public Class MainForm
 
     Private Sub mnuFileRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileRestore.Click
 
-        Dim Env As Roton.Environment = LoadWorld(2)
+        Dim Env As Roton.Environment = LoadWorld(3)
         If Not (Env Is Nothing) Then
             StartGame(Env, OFDWorld.FileName)
         End If
