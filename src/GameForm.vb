@@ -29,9 +29,8 @@ Public Class GameForm
     End Sub
 
     Private Sub GameForm_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        ' Resize also comes while the window is being made, before Load makes the engine. A
-        ' minimized window has no client area to draw in.
-        If Not (Engine Is Nothing) AndAlso WindowState <> FormWindowState.Minimized Then Engine.Resized()
+        ' Resize also comes while the window is being made, before Load makes the engine.
+        If Not (Engine Is Nothing) Then Engine.Resized()
     End Sub
 
     Private Sub GameForm_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
