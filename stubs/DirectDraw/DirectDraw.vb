@@ -21,12 +21,12 @@ Namespace Microsoft.DirectX.DirectDraw
     End Class
 
     Public Class Device
-        Friend Window As Control
+        Friend Window As Form
 
         Public Sub New(ByVal Flags As CreateFlags)
         End Sub
 
-        Public Sub SetCooperativeLevel(ByVal Target As Control, ByVal Level As CooperativeLevelFlags)
+        Public Sub SetCooperativeLevel(ByVal Target As Form, ByVal Level As CooperativeLevelFlags)
             Window = Target
         End Sub
     End Class
@@ -41,7 +41,7 @@ Namespace Microsoft.DirectX.DirectDraw
     End Class
 
     Public Class Clipper
-        Public Window As Control
+        Public Window As Form
 
         Public Sub New(ByVal Dev As Device)
         End Sub
