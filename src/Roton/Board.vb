@@ -12,13 +12,12 @@ Public Class Board
     Public RestartZap As Boolean
     Public EnterX, EnterY As Integer
     Public TimeLimit As Integer
-    Public ReadOnly Width, Height, MaxThings As Integer
+    Public ReadOnly Width, Height As Integer
     Private Edge, Empty, Player As Element
 
     Public Sub New(ByVal Width As Integer, ByVal Height As Integer, ByVal MaxThings As Integer, ByVal Edge As Element, ByVal Empty As Element, ByVal Player As Element)
         Me.Width = Width
         Me.Height = Height
-        Me.MaxThings = MaxThings
         Me.Edge = Edge
         Me.Empty = Empty
         Me.Player = Player
