@@ -72,7 +72,8 @@ Public Class DirectDrawEngine
 
         Try
             Primary.Restore()
-            BackgroundSurface.Restore()
+            ' A surface lost while it was being made leaves BackgroundSurface as Nothing.
+            If Not BackgroundSurface Is Nothing Then BackgroundSurface.Restore()
         Catch ex As WrongModeException
         End Try
 
@@ -92,6 +93,7 @@ Public Class DirectDrawEngine
             ClientArea = Target.RectangleToScreen(Target.ClientRectangle)
         End If
 
+        If Not BackgroundBuffer Is Nothing Then BackgroundBuffer.Dispose()
         BackgroundBuffer = New Bitmap(ClientArea.Width, ClientArea.Height, Imaging.PixelFormat.Format32bppPArgb)
 
         Try

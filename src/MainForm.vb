@@ -37,6 +37,8 @@ Public Class MainForm
 
         ' "FileDrop" data is an array of full file paths.
         Dim Files() As String = DirectCast(e.Data.GetData("FileDrop"), String())
+        ' Text and other data that are not files hold no "FileDrop" data, and open nothing.
+        If Files Is Nothing Then Exit Sub
         Dim Resolved As New List(Of Roton.Environment)
         Dim EnvData As Integer = e.KeyState
         Dim Forms As New List(Of Form)
@@ -131,17 +133,20 @@ Public Class MainForm
         End With
 
         'when the user presses ok, save
-        With SFDWorld
-            If .ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Dim FileName As String = .FileName
-                Dim SaveWorldStream As New IO.FileStream(FileName, _
-                 IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Read)
-                Roton.File.Save(SaveWorldStream, E)
-                SaveWorldStream.Dispose()
-            End If
-        End With
-
-        SFDOpen = False
+        ' A save that fails still closes its file and lets the next save ask again.
+        Try
+            With SFDWorld
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    Dim FileName As String = .FileName
+                    Using SaveWorldStream As New IO.FileStream(FileName, _
+                     IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Read)
+                        Roton.File.Save(SaveWorldStream, E)
+                    End Using
+                End If
+            End With
+        Finally
+            SFDOpen = False
+        End Try
     End Sub
 
     Private Function GetFont(ByVal FileName As String) As Byte()
@@ -228,25 +233,31 @@ Public Class MainForm
         OFDOpen = True
 
         'request file
-        With OFDWorld
-            ' FilterIndex is 1-based and follows the filter order in OFDWorld: 1 is all supported
-            ' files, 2 is world files, 3 is saved games.
-            .FilterIndex = ExtensionIndex
-            If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+        ' A load that throws still lets the next request show the dialog.
+        Try
+            With OFDWorld
+                ' FilterIndex is 1-based and follows the filter order in OFDWorld: 1 is all supported
+                ' files, 2 is world files, 3 is saved games.
+                .FilterIndex = ExtensionIndex
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
 
-                'load file
-                E = LoadWorldFile(.FileName)
-            End If
-        End With
+                    'load file
+                    E = LoadWorldFile(.FileName)
+                End If
+            End With
+        Finally
+            OFDOpen = False
+        End Try
 
         'return value
-        OFDOpen = False
         Return E
     End Function
 
     Private Function LoadWorldFile(ByVal FileName As String) As Roton.Environment
         Dim E As Roton.Environment = Nothing
 
+        ' A missing file or a folder fails to load, and gives Nothing.
+        If Not My.Computer.FileSystem.FileExists(FileName) Then Return E
 
         'set up cache for this environment
         Dim NewCache As New Roton.FileCache
@@ -257,53 +268,57 @@ Public Class MainForm
         Dim LoadWorldStream As New IO.FileStream(FileName, _
          IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
 
-        'if zip archive, prompt for world name
-        If FileName.ToUpper.EndsWith(".ZIP") Then
-            ' The whole archive is imported into the cache, and the world is then read from the
-            ' cache, not from the zip stream.
-            NewCache.ImportZipArchive(LoadWorldStream)
+        ' A world or zip that throws while it loads still closes its file.
+        Try
+            'if zip archive, prompt for world name
+            If FileName.ToUpper.EndsWith(".ZIP") Then
+                ' The whole archive is imported into the cache, and the world is then read from the
+                ' cache, not from the zip stream.
+                NewCache.ImportZipArchive(LoadWorldStream)
 
-            Dim AvailableWorlds As String()
-            AvailableWorlds = LoadWorldGetWorlds(NewCache.FileList)
+                Dim AvailableWorlds As String()
+                AvailableWorlds = LoadWorldGetWorlds(NewCache.FileList)
 
-            Dim State As Boolean
-            ' With one world it is taken without asking. With none, or a cancelled prompt,
-            ' FileName is empty and E stays Nothing.
-            If AvailableWorlds.Length > 1 Then
-                'multiple worlds, prompt
-                State = (MultiWorld.ShowDialog(AvailableWorlds) _
-                 = Windows.Forms.DialogResult.OK)
+                Dim State As Boolean
+                ' With one world it is taken without asking. With none, or a cancelled prompt,
+                ' FileName is empty and E stays Nothing.
+                If AvailableWorlds.Length > 1 Then
+                    'multiple worlds, prompt
+                    State = (MultiWorld.ShowDialog(AvailableWorlds) _
+                     = Windows.Forms.DialogResult.OK)
 
-                'set file name or cancel
-                If State Then
-                    FileName = AvailableWorlds(MultiWorld.SelectedIndex)
+                    'set file name or cancel
+                    If State Then
+                        FileName = AvailableWorlds(MultiWorld.SelectedIndex)
+                    Else
+                        FileName = ""
+                    End If
+                ElseIf AvailableWorlds.Length = 1 Then
+
+                    'single world, select it
+                    FileName = AvailableWorlds(0)
                 Else
                     FileName = ""
                 End If
-            ElseIf AvailableWorlds.Length = 1 Then
 
-                'single world, select it
-                FileName = AvailableWorlds(0)
+                'open world
+                If FileName <> "" Then
+                    E = Roton.File.Load(NewCache.LoadFileStream(FileName))
+                End If
             Else
-                FileName = ""
+
+                'regular file, load normally
+                E = Roton.File.Load(LoadWorldStream)
             End If
 
-            'open world
-            If FileName <> "" Then
-                E = Roton.File.Load(NewCache.LoadFileStream(FileName))
+            'attach cache
+            If Not (E Is Nothing) Then
+                ' The cache is attached only when a world actually loaded.
+                E.Cache = NewCache
             End If
-        Else
-
-            'regular file, load normally
-            E = Roton.File.Load(LoadWorldStream)
-        End If
-
-        'attach cache
-        If Not (E Is Nothing) Then
-            ' The cache is attached only when a world actually loaded.
-            E.Cache = NewCache
-        End If
-        LoadWorldStream.Dispose()
+        Finally
+            LoadWorldStream.Dispose()
+        End Try
 
         'return world
         Return E

@@ -10,6 +10,8 @@ Public Class FileTests
         Dim Code As New CodeContainer("@Guard" + vbCr + "#end" + vbCr)
         With Env
             .World.Name = "ROUND"
+            ' A name longer than its field is cut to fit.
+            .Boards(0).Name = New String("B"c, 70)
             .World.Keys(2) = True
             .World.Flags.Add("OPEN")
             .Boards(0).ExitE = 1

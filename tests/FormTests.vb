@@ -5,8 +5,8 @@ Imports Minodex.Roton
 ''' </summary>
 Public Class FormTests
 
-    'MainForm as the window system drives it: a drop raises its DragDrop event. It is started with
-    'no worlds: Shown would open the test host's own arguments.
+    'MainForm as the window system drives it: a drop raises its DragDrop event, and a key goes to its
+    'shortcuts. It is started with no worlds: Shown would open the test host's own arguments.
     Private Class DropTarget
         Inherits MainForm
 
@@ -16,7 +16,33 @@ Public Class FormTests
         Public Sub Drop(ByVal ParamArray Files() As String)
             OnDragDrop(New DragEventArgs(New DataObject(DataFormats.FileDrop, Files), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
         End Sub
+
+        Public Sub DropText(ByVal Text As String)
+            OnDragDrop(New DragEventArgs(New DataObject(DataFormats.Text, Text), 0, 0, 0, DragDropEffects.All, DragDropEffects.All))
+        End Sub
+
+        Public Sub Press(ByVal Key As Keys)
+            ProcessCmdKey(Message.Create(Handle, &H100, CType(Key And Keys.KeyCode, IntPtr), IntPtr.Zero), Key)
+        End Sub
     End Class
+
+    'Answers the next file dialog with Path, as a user who types it and presses Enter.
+    Private Shared Sub Answer(ByVal Path As String)
+        Dim Clock As New Timer With {.Interval = 100}
+        AddHandler Clock.Tick, Sub()
+                                   For Each Dialog As Form In Application.OpenForms
+                                       If Dialog.Modal Then
+                                           Clock.Dispose()
+                                           For Each Box As Control In Dialog.Controls
+                                               If TypeOf Box Is ComboBox AndAlso DirectCast(Box, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then Box.Text = Path
+                                           Next
+                                           DirectCast(Dialog.AcceptButton, Button).PerformClick()
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        Clock.Start()
+    End Sub
 
     <Fact>
     Public Sub GameWindowDrawsEachTileInItsColours()
@@ -65,7 +91,9 @@ Public Class FormTests
 
         Dim Main As New DropTarget
         Main.Show()
-        Main.Drop(IO.Path.Combine(Folder, "town.zip"), IO.Path.Combine(Folder, "notes.txt"), IO.Path.Combine(Folder, "super.szt"))
+        ' Text, a missing file and a folder open nothing.
+        Main.DropText("town.zzt")
+        Main.Drop(IO.Path.Combine(Folder, "town.zip"), IO.Path.Combine(Folder, "notes.txt"), IO.Path.Combine(Folder, "gone.zzt"), Folder, IO.Path.Combine(Folder, "super.szt"))
         Dim Names As New List(Of String)
         For Each Child As GameForm In Main.MdiChildren
             Names.Add(Child.Text)
@@ -81,6 +109,33 @@ Public Class FormTests
         ' Save follows the active window, and goes with the last one.
         Assert.Same(ActiveWindow.Environment, Active)
         Assert.Null(Closed)
+    End Sub
+
+    <Fact>
+    Public Sub OpenAndSaveAskAgainAfterAFailure()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        IO.Directory.CreateDirectory(Folder)
+        Dim Town As Environment = Roton.File.Create(EnvironmentGameType.ZZT)
+        Town.World.Name = "TOWN"
+        IO.File.WriteAllBytes(IO.Path.Combine(Folder, "town.zzt"), Bytes(Town))
+        ' A world whose header ends after its type.
+        IO.File.WriteAllBytes(IO.Path.Combine(Folder, "cut.zzt"), New Byte() {&HFF, &HFF, 0, 0})
+
+        Dim Main As New DropTarget
+        Main.Show()
+        Answer(IO.Path.Combine(Folder, "cut.zzt"))
+        Assert.Throws(Of IO.EndOfStreamException)(Sub() Main.Press(Keys.Control Or Keys.O))
+        Answer(IO.Path.Combine(Folder, "town.zzt"))
+        Main.Press(Keys.Control Or Keys.O)
+        Dim Opened As String = Main.ActiveEnvironment.World.Name
+        ' A folder that takes no files refuses the save.
+        Answer("/proc/town.zzt")
+        Assert.ThrowsAny(Of Exception)(Sub() Main.Press(Keys.Control Or Keys.S))
+        Answer(IO.Path.Combine(Folder, "saved.zzt"))
+        Main.Press(Keys.Control Or Keys.S)
+        Main.Close()
+        Assert.Equal("TOWN", Opened)
+        Assert.Equal("TOWN", Roton.File.Load(IO.File.OpenRead(IO.Path.Combine(Folder, "saved.zzt"))).World.Name)
     End Sub
 
     <Fact>

@@ -900,10 +900,10 @@ Public NotInheritable Class File
 
         Public Sub WriteZZTString(ByVal OutputString As String, ByVal FixedLength As Integer)
             If OutputString Is Nothing Then OutputString = ""
-            Dim L As Byte = OutputString.Length
+            Dim L As Byte = Math.Min(OutputString.Length, FixedLength)
             Dim S() As Char = CType(OutputString, Char())
             ' This pads the string with null characters up to FixedLength, or cuts it short. The
-            ' length byte written first still holds the original length.
+            ' length byte written first counts only the characters kept, as the reader expects.
             ReDim Preserve S(FixedLength - 1)
             'Write the array to the data stream.
             Write(L)
