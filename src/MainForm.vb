@@ -40,8 +40,6 @@ Public Class MainForm
         ' Text and other data that are not files hold no "FileDrop" data, and open nothing.
         If Files Is Nothing Then Exit Sub
         Dim Resolved As New List(Of Roton.Environment)
-        Dim EnvData As Integer = e.KeyState
-        Dim Forms As New List(Of Form)
 
         'load every file selected
         For Each Path As String In Files
@@ -157,7 +155,7 @@ Public Class MainForm
         With My.Computer.FileSystem
             ' Strips the extension, so "town.zzt" becomes "town" and "town.com", then "town.chr",
             ' are probed beside the world file.
-            If CBool(.GetName(CStr(FileName.Contains(".")))) Then
+            If FileName.Contains(".") Then
                 FileName = FileName.Substring(0, FileName.LastIndexOf("."))
             End If
 
