@@ -105,11 +105,6 @@ Public Class DirectDrawEngine
 
     Public Sub Update(ByVal BackgroundData As Bitmap, ByVal Rect As Rectangle)
 
-        Dim FX As New DrawEffects
-        Dim FxG As Graphics = Nothing
-
-        Dim Flip As New DrawEffects
-
         Dim Dest As Rectangle
 
 

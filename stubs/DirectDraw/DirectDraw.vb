@@ -17,9 +17,6 @@ Namespace Microsoft.DirectX.DirectDraw
         None
     End Enum
 
-    Public Class DrawEffects
-    End Class
-
     Public Class Device
         Friend Window As Form
 
