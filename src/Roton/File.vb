@@ -737,41 +737,41 @@ Public NotInheritable Class File
         Area = Tiles.Length
         ' Tiles(0) is read unconditionally, so Tiles must not be empty.
         CurrentColor = Tiles(0).Color
-        Dim CPElementValue As Byte
-        CPElementValue = Library(Tiles(0).Element.ID)
+        Dim CurrentElement As Byte
+        CurrentElement = Library(Tiles(0).Element.ID)
         CurrentRunOfElement = 1
         CurrentIndex = 1
         Do
             'Compare the most current tile to the current repeating pattern color and tile.
             'If it matches the pattern, increase the current run length. Otherwise, store
             'the repeating pattern and begin searching for another one.
-            Dim IterColor, IterRunOfElement As Byte
+            Dim IterColor, IterElement As Byte
             IterColor = Tiles(CurrentIndex).Color And &HFF
-            IterRunOfElement = Library(Tiles(CurrentIndex).Element.ID)
+            IterElement = Library(Tiles(CurrentIndex).Element.ID)
             'Compare the colors first, since this check takes the least amount of time if
             'they match and we get a lot of colors that don't match.
-            Dim ColorMismatch As Boolean
+            Dim PatternEnds As Boolean
             If CurrentColor <> IterColor Then
-                ColorMismatch = True
+                PatternEnds = True
                 'Check for a tile mismatch.
-            ElseIf CPElementValue <> IterRunOfElement Then
-                ColorMismatch = True
+            ElseIf CurrentElement <> IterElement Then
+                PatternEnds = True
                 'Check the run length.
             ElseIf CurrentRunOfElement = 255 Then
-                ColorMismatch = True
+                PatternEnds = True
             Else
-                ColorMismatch = False
+                PatternEnds = False
             End If
-            If ColorMismatch Then
+            If PatternEnds Then
                 'The end of the most current repeating pattern was found. Save this pattern
                 'and start a new search for another one.
                 Target.WriteByte(CurrentRunOfElement)
-                Target.WriteByte(CPElementValue)
+                Target.WriteByte(CurrentElement)
                 Target.WriteByte(CurrentColor)
                 ' The count is reset to 0 because the step below adds one for the tile that starts
                 ' the new run.
                 CurrentRunOfElement = 0
-                CPElementValue = IterRunOfElement
+                CurrentElement = IterElement
                 CurrentColor = IterColor
                 'This affects subsequent steps.
             End If
@@ -781,7 +781,7 @@ Public NotInheritable Class File
         Loop While CurrentIndex < Area
         ' The loop writes a run only on a mismatch, so the last run is always written here.
         Target.WriteByte(CurrentRunOfElement)
-        Target.WriteByte(CPElementValue)
+        Target.WriteByte(CurrentElement)
         Target.WriteByte(CurrentColor)
     End Sub
 
